@@ -1,0 +1,153 @@
+using System;
+using System.ComponentModel;
+using System.Diagnostics;
+using System.IO;
+using System.Net;
+using System.Text;
+using System.Windows;
+using System.Windows.Controls;
+using BKCommon;
+using Newtonsoft.Json.Linq;
+
+namespace Updater
+{
+    public sealed partial class UpdateWindow : Window
+    {
+        private string VersionUpdate;
+        private string LinkUpdate;
+        private string file;
+        private string Extension;
+
+        public UpdateWindow()
+        {
+            VersionUpdate = "?version=" + Info.AppV;
+            LinkUpdate = string.Empty;
+            file = string.Empty;
+            Extension = string.Empty;
+            InitializeComponent();
+        }
+
+        private async void BTN_Loaded(object sender, RoutedEventArgs e)
+        {
+            InitializeComponent();
+            VersionApp.Content = "Version actuelle de votre application:" + BKCommon.Info.AppV;
+            checkUpdate();
+        }
+
+        private async void checkUpdate()
+        {
+            ServicePointManager.Expect100Continue = true;
+            ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
+            WebRequest request = WebRequest.Create(new Uri(VersionUpdate));
+            request.Credentials = CredentialCache.DefaultCredentials;
+            string headerAccesToken = Encoding.Default.GetString(Convert.FromBase64String(AppPaths.arn("YOUR_API_TOKEN", TextLookup.zd(84787840), string.Empty, string.Empty, string.Empty)));
+            request.Headers.Add(TextLookup.zd(84787840), headerAccesToken);
+
+            try
+            {
+                using (WebResponse response = await request.GetResponseAsync())
+                using (Stream dataStream = response.GetResponseStream())
+                using (var sr = new StreamReader(dataStream))
+                {
+                    string rep = await sr.ReadToEndAsync();
+
+                    var Resultat = JObject.Parse(rep);
+
+                    if (Convert.ToDouble(Resultat["updateStatus"].ToString()) == 0)
+                    {
+                        this.Dispatcher.Invoke(new Action(() =>
+                        {
+
+                            LinkUpdate = Resultat["appUrl"].ToString();
+
+                            ResultTextBox.Text = Resultat["lastVersion"].ToString();
+
+                            ActionButton.Content = Resultat["updateMessage"].ToString();
+
+                            ActionButton.IsEnabled = true;
+
+                        }));
+                    }
+                    else
+                    {
+                        this.Dispatcher.Invoke(new Action(() =>
+                        {
+                            ActionButton.Content = Resultat["updateMessage"].ToString();
+                            ResultTextBox.Text = Resultat["lastVersion"].ToString();
+                            ActionButton.Content = "Aucune mise à jour disponible";
+                            ActionButton.IsEnabled = false;
+                        }));
+                    }
+                }
+
+
+            }
+            catch (Exception ex)
+            {
+                ActionButton.Content = "Aucune mise à jour disponible";
+                ResultTextBox.Text = "Aucune mise à jour disponible:" + ex.ToString();
+                ActionButton.IsEnabled = false;
+            }
+        }
+
+        private void Cancel(object sender, RoutedEventArgs e)
+        {
+            this.Close();
+        }
+
+        private void DownloadandRun(object sender, RoutedEventArgs e)
+        {
+            ActionButton.IsEnabled = false;
+
+            DownloadFile();
+        }
+
+        private void DownloadFile()
+        {
+            int Random = new Random().Next(10000, 999999);
+
+            Extension = "UpdateGestionnaire" + Convert.ToString(Random) + ".exe";
+
+            WebClient req = new WebClient();
+
+            req.Headers.Add(TextLookup.zd(84788977), TextLookup.zd(84788928));
+            req.Headers.Add(TextLookup.zd(84793676), TextLookup.zd(84793683));
+            req.Headers.Add(TextLookup.zd(84793635), TextLookup.zd(84793657));
+            req.Headers.Add(TextLookup.zd(84793631), TextLookup.zd(84793845));
+            req.Headers.Add(TextLookup.zd(84793805), TextLookup.zd(84793808));
+
+            file = LinkUpdate;
+
+            req.DownloadProgressChanged += new DownloadProgressChangedEventHandler(DownloadFileCallback1);
+            req.DownloadFileCompleted += new AsyncCompletedEventHandler(DownloadFileCallback2);
+            req.DownloadFileAsync(new Uri(file), AppPaths.arn() + Extension);
+        }
+
+        private void DownloadFileCallback1(object sender, DownloadProgressChangedEventArgs e)
+        {
+            ActionButton.Content = String.Format(TextLookup.zd(84793437), e.ProgressPercentage);
+        }
+
+        private void DownloadFileCallback2(object sender, AsyncCompletedEventArgs e)
+        {
+            ActionButton.IsEnabled = true;
+
+            if (e.Error != null)
+            {
+                System.Windows.Forms.MessageBox.Show(TextLookup.zd(84793386) + e.Error.Message);
+                return;
+            }
+
+            ActionButton.Content = TextLookup.zd(84793349);
+
+            Process.Start(new ProcessStartInfo
+            {
+                FileName = AppPaths.arn() + Extension
+                ,
+                Verb = TextLookup.zd(84793354)
+            });
+
+            Application.Current.Shutdown();
+        }
+    }
+}
