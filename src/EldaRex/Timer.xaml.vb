@@ -17,8 +17,8 @@ Class Timer
 
 
     Private Sub Load(sender As Object, e As System.EventArgs)
-        secondSound = New System.Media.SoundPlayer(My.Resources.second)
-        timeOverSound = New System.Media.SoundPlayer(My.Resources.timeOver)
+        secondSound = New System.Media.SoundPlayer(My.Resources.TickSound)
+        timeOverSound = New System.Media.SoundPlayer(My.Resources.AlarmSound)
         StartStop()
 
         ' Create the DispatcherTimer
