@@ -6,7 +6,7 @@ using System.Net;
 using System.Text;
 using System.Windows;
 using System.Windows.Controls;
-using BKCommon;
+using Library.Common;
 using Newtonsoft.Json.Linq;
 
 namespace Updater
@@ -30,7 +30,7 @@ namespace Updater
         private async void BTN_Loaded(object sender, RoutedEventArgs e)
         {
             InitializeComponent();
-            VersionApp.Content = "Version actuelle de votre application:" + BKCommon.Info.AppV;
+            VersionApp.Content = "Version actuelle de votre application:" + Info.AppV;
             checkUpdate();
         }
 
@@ -40,8 +40,8 @@ namespace Updater
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
             WebRequest request = WebRequest.Create(new Uri(VersionUpdate));
             request.Credentials = CredentialCache.DefaultCredentials;
-            string headerAccesToken = Encoding.Default.GetString(Convert.FromBase64String(AppPaths.arn("YOUR_API_TOKEN", TextLookup.zd(84787840), string.Empty, string.Empty, string.Empty)));
-            request.Headers.Add(TextLookup.zd(84787840), headerAccesToken);
+            string headerAccesToken = Encoding.Default.GetString(Convert.FromBase64String(IniFile.ReadIniString("YOUR_API_TOKEN", StringTable.GetString(84787840), string.Empty, string.Empty, string.Empty)));
+            request.Headers.Add(StringTable.GetString(84787840), headerAccesToken);
 
             try
             {
@@ -110,22 +110,22 @@ namespace Updater
 
             WebClient req = new WebClient();
 
-            req.Headers.Add(TextLookup.zd(84788977), TextLookup.zd(84788928));
-            req.Headers.Add(TextLookup.zd(84793676), TextLookup.zd(84793683));
-            req.Headers.Add(TextLookup.zd(84793635), TextLookup.zd(84793657));
-            req.Headers.Add(TextLookup.zd(84793631), TextLookup.zd(84793845));
-            req.Headers.Add(TextLookup.zd(84793805), TextLookup.zd(84793808));
+            req.Headers.Add(StringTable.GetString(84788977), StringTable.GetString(84788928));
+            req.Headers.Add(StringTable.GetString(84793676), StringTable.GetString(84793683));
+            req.Headers.Add(StringTable.GetString(84793635), StringTable.GetString(84793657));
+            req.Headers.Add(StringTable.GetString(84793631), StringTable.GetString(84793845));
+            req.Headers.Add(StringTable.GetString(84793805), StringTable.GetString(84793808));
 
             file = LinkUpdate;
 
             req.DownloadProgressChanged += new DownloadProgressChangedEventHandler(DownloadFileCallback1);
             req.DownloadFileCompleted += new AsyncCompletedEventHandler(DownloadFileCallback2);
-            req.DownloadFileAsync(new Uri(file), AppPaths.arn() + Extension);
+            req.DownloadFileAsync(new Uri(file), IniFile.EnsureDataFolder() + Extension);
         }
 
         private void DownloadFileCallback1(object sender, DownloadProgressChangedEventArgs e)
         {
-            ActionButton.Content = String.Format(TextLookup.zd(84793437), e.ProgressPercentage);
+            ActionButton.Content = String.Format(StringTable.GetString(84793437), e.ProgressPercentage);
         }
 
         private void DownloadFileCallback2(object sender, AsyncCompletedEventArgs e)
@@ -134,17 +134,17 @@ namespace Updater
 
             if (e.Error != null)
             {
-                System.Windows.Forms.MessageBox.Show(TextLookup.zd(84793386) + e.Error.Message);
+                System.Windows.Forms.MessageBox.Show(StringTable.GetString(84793386) + e.Error.Message);
                 return;
             }
 
-            ActionButton.Content = TextLookup.zd(84793349);
+            ActionButton.Content = StringTable.GetString(84793349);
 
             Process.Start(new ProcessStartInfo
             {
-                FileName = AppPaths.arn() + Extension
+                FileName = IniFile.EnsureDataFolder() + Extension
                 ,
-                Verb = TextLookup.zd(84793354)
+                Verb = StringTable.GetString(84793354)
             });
 
             Application.Current.Shutdown();
