@@ -31,11 +31,12 @@ Public Class CountdownWindow
     End Sub
 
     Private Sub TimeTextBox_TextChanged(sender As Object, e As TextChangedEventArgs)
-        If minutes <> CInt(MinutesTextBox.Text) Then
-            minutes = CInt(MinutesTextBox.Text)
+        Dim value As Integer
+        If Integer.TryParse(MinutesTextBox.Text, value) AndAlso minutes <> value Then
+            minutes = value
         End If
-        If seconds <> CInt(SecondsTextBox.Text) Then
-            seconds = CInt(SecondsTextBox.Text)
+        If Integer.TryParse(SecondsTextBox.Text, value) AndAlso seconds <> value Then
+            seconds = value
         End If
         totalSeconds = minutes * 60 + seconds
     End Sub
@@ -123,6 +124,7 @@ Public Class CountdownWindow
     End Sub
 
     Private Sub CloseButton_Click(sender As Object, e As RoutedEventArgs)
+        countdownTimer.Stop()
         Close()
     End Sub
 End Class

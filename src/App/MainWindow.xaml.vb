@@ -60,6 +60,8 @@ Public Class MainWindow
     End Sub
 
     Private Sub CoreWebView2_NewWindowRequested(ByVal sender As Object, ByVal e As Microsoft.Web.WebView2.Core.CoreWebView2NewWindowRequestedEventArgs)
+        ' Another site is left to open in its own WebView2 window, which has no host object.
+        If Uri.Compare(New Uri(e.Uri), New Uri(WebView.CoreWebView2.Source), UriComponents.SchemeAndServer, UriFormat.Unescaped, StringComparison.OrdinalIgnoreCase) <> 0 Then Return
         e.Handled = True
         WebView.CoreWebView2.Navigate(e.Uri)
     End Sub

@@ -32,11 +32,12 @@ Class Timer
     End Sub
 
     Private Sub TextChanged(sender As Object, e As TextChangedEventArgs)
-        If munites <> CType(TextBox1.Text, Integer) Then
-            munites = CType(TextBox1.Text, Integer)
+        Dim value As Integer
+        If Integer.TryParse(TextBox1.Text, value) AndAlso munites <> value Then
+            munites = value
         End If
-        If seconds <> CType(TextBox2.Text, Integer) Then
-            seconds = CType(TextBox2.Text, Integer)
+        If Integer.TryParse(TextBox2.Text, value) AndAlso seconds <> value Then
+            seconds = value
         End If
         time = munites * 60 + seconds
     End Sub
@@ -126,6 +127,7 @@ Class Timer
     End Sub
 
     Private Sub Exits(sender As Object, e As RoutedEventArgs)
+        tickTimer.Stop()
         Me.Close()
     End Sub
 
