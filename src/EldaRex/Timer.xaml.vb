@@ -8,7 +8,7 @@ Class Timer
     ''' 60 matches the initial "01":"00" shown in the text boxes.
     ''' </summary>
     Dim time As Integer = 60
-    Dim munites As Integer = 1
+    Dim minutes As Integer = 1
     Dim seconds As Integer = 0
     Dim running As Boolean = False
     Dim tickTimer As System.Windows.Threading.DispatcherTimer
@@ -33,13 +33,13 @@ Class Timer
 
     Private Sub TextChanged(sender As Object, e As TextChangedEventArgs)
         Dim value As Integer
-        If Integer.TryParse(TextBox1.Text, value) AndAlso munites <> value Then
-            munites = value
+        If Integer.TryParse(TextBox1.Text, value) AndAlso minutes <> value Then
+            minutes = value
         End If
         If Integer.TryParse(TextBox2.Text, value) AndAlso seconds <> value Then
             seconds = value
         End If
-        time = munites * 60 + seconds
+        time = minutes * 60 + seconds
     End Sub
     Private Sub UpDown(sender As Object, e As RoutedEventArgs)
         Dim clickedButton As Button = CType(sender, Button)
@@ -61,25 +61,25 @@ Class Timer
                     time -= 1
                 End If
         End Select
-        MuniteSeconds()
+        ShowMinutesSeconds()
     End Sub
-    Private Sub MuniteSeconds()
+    Private Sub ShowMinutesSeconds()
         If time <= 0 Then
             time = 0
         End If
         ' Splits the total into minutes and seconds, for example 125 becomes "02" and "05".
         ' Seconds-up past 59 carries into the minutes this way.
-        munites = time \ 60
+        minutes = time \ 60
         seconds = time Mod 60
 
-        TextBox1.Text = munites.ToString("D2")
+        TextBox1.Text = minutes.ToString("D2")
         TextBox2.Text = seconds.ToString("D2")
     End Sub
     ''' <summary>
     ''' Start1 and Stop1 share one grid cell, so exactly one is shown.
     ''' </summary>
     Private Sub StartStop()
-        If running = True Then
+        If running Then
             Start1.Visibility = Visibility.Hidden
             Stop1.Visibility = Visibility.Visible
         Else
@@ -104,7 +104,7 @@ Class Timer
             running = False
             timeOverSound.Play()
         End If
-        MuniteSeconds()
+        ShowMinutesSeconds()
         StartStop()
     End Sub
     Private Sub TimerStart(sender As Object, e As RoutedEventArgs)
