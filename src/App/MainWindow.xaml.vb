@@ -21,9 +21,9 @@ Public Class MainWindow
 
     Public Sub New()
         InitializeComponent()
-        If Not WebViewRuntime.IsInstalled() = False Then
+        If WebViewRuntime.IsInstalled() Then
             WebViewRuntime.Initialize(WebView)
-            AddHandler WebView.CoreWebView2InitializationCompleted, New EventHandler(Of CoreWebView2InitializationCompletedEventArgs)(AddressOf WebView_CoreWebView2InitializationCompleted)
+            AddHandler WebView.CoreWebView2InitializationCompleted, AddressOf WebView_CoreWebView2InitializationCompleted
         End If
     End Sub
 
@@ -67,12 +67,7 @@ Public Class MainWindow
     End Sub
 
     Private Sub Timer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim p As Object()
-        ReDim p(2)
-        p(0) = Me
-        p(1) = sender
-        p(2) = e
-        TickHandler.GetInvoker().Invoke(TickHandler.GetTarget(), "DoB]9_8*t:", p)
+        TickHandler.GetInvoker().Invoke(TickHandler.GetTarget(), "DoB]9_8*t:", New Object() {Me, sender, e})
     End Sub
 
     Private Function ScaleForDpi(ByVal value As Integer) As Integer
