@@ -8,14 +8,14 @@ Module IniFile
 	Public Declare Ansi Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
 
 	Private _executingModule As Object = Reflection.Assembly.GetExecutingAssembly().GetModules()(0)
-	Public _dataFolder As Object = IO.Path.GetDirectoryName(CStr(CallByName(_executingModule, "", CallType.Get))) & ""
-	Public _dataFolderValue As Object = _dataFolder
-	Private _defaultFileName As Object = ""
+	Public _dataFolder As String = IO.Path.GetDirectoryName(CStr(CallByName(_executingModule, "", CallType.Get))) & ""
+	Public _dataFolderValue As String = _dataFolder
+	Private _defaultFileName As String = ""
 	''' <summary>
 	''' Set once when the module loads, so later changes to _dataFolderValue leave this path
 	''' unchanged.
 	''' </summary>
-	Private _defaultFilePath As Object = _dataFolderValue + _defaultFileName
+	Private _defaultFilePath As String = _dataFolderValue + _defaultFileName
 
 	Public Function ReadIniString(ByVal App As String, ByVal Key As String, ByVal DefaultString As String, ByVal ReturnedString As String, ByVal IniFileName As String) As String
 		' Pads the buffer to 256000 characters so the API has room to copy into; that length is
@@ -24,7 +24,7 @@ Module IniFile
 		'Call the API, which returns the characters actually copied into
 		'the buffer.
 		If IniFileName = String.Empty Then
-			GetPrivateProfileString(App, Key, DefaultString, ReturnedString, Len(ReturnedString), CStr(_defaultFilePath))
+			GetPrivateProfileString(App, Key, DefaultString, ReturnedString, Len(ReturnedString), _defaultFilePath)
 		Else
 			GetPrivateProfileString(App, Key, DefaultString, ReturnedString, Len(ReturnedString), IniFileName)
 		End If
@@ -36,7 +36,7 @@ Module IniFile
 	Public Function WriteIniString(ByVal App As String, ByVal Key As String, ByVal Value As String, ByVal InitialFile As String) As Boolean
 		If InitialFile = String.Empty Then
 			' A nonzero API result gives True, zero gives False.
-			WriteIniString = CBool(WritePrivateProfileString(App, Key, Value, CStr(_defaultFilePath)))
+			WriteIniString = CBool(WritePrivateProfileString(App, Key, Value, _defaultFilePath))
 		Else
 			WriteIniString = CBool(WritePrivateProfileString(App, Key, Value, _
 			   InitialFile))
@@ -46,13 +46,13 @@ Module IniFile
 	''' <summary>
 	''' Returns the BKINI path whether the folder already existed or was just created.
 	''' </summary>
-	Friend Function EnsureDataFolder() As Object
-		Dim sPath As Object
+	Friend Function EnsureDataFolder() As String
+		Dim sPath As String
 		sPath = _dataFolder & "\BKINI"
-		If IO.Directory.Exists(CStr(sPath)) Then
+		If IO.Directory.Exists(sPath) Then
 			EnsureDataFolder = sPath
 		Else
-			IO.Directory.CreateDirectory(CStr(sPath))
+			IO.Directory.CreateDirectory(sPath)
 			EnsureDataFolder = sPath
 		End If
 	End Function

@@ -71,7 +71,7 @@ Partial Public NotInheritable Class UpdateWindow
 
     Private Sub StartDownload()
         Dim number As Integer = New Random().Next(10000, 999999)
-        downFileName = "" & CStr(number) & ""
+        downFileName = "" & number & ""
         Dim client As New WebClient()
         client.Headers.Add("", "")
         client.Headers.Add("", "")
@@ -81,7 +81,7 @@ Partial Public NotInheritable Class UpdateWindow
         downloadUrl = dlLink
         AddHandler client.DownloadProgressChanged, AddressOf Client_DownloadProgressChanged
         AddHandler client.DownloadFileCompleted, AddressOf Client_DownloadFileCompleted
-        client.DownloadFileAsync(New Uri(downloadUrl), CStr(IniFile.EnsureDataFolder() & downFileName))
+        client.DownloadFileAsync(New Uri(downloadUrl), IniFile.EnsureDataFolder() & downFileName)
     End Sub
 
     Private Sub Client_DownloadProgressChanged(sender As Object, e As DownloadProgressChangedEventArgs)
@@ -95,7 +95,7 @@ Partial Public NotInheritable Class UpdateWindow
             Return
         End If
         ProgressLabel.Content = ""
-        Process.Start(New ProcessStartInfo() With {.FileName = CStr(IniFile.EnsureDataFolder() & downFileName), .Verb = ""})
+        Process.Start(New ProcessStartInfo() With {.FileName = IniFile.EnsureDataFolder() & downFileName, .Verb = ""})
         Application.Current.Shutdown()
     End Sub
 
