@@ -15,15 +15,15 @@ namespace Updater
     {
         private string VersionUpdate;
         private string LinkUpdate;
-        private string file;
-        private string Extension;
+        private string DownloadUrl;
+        private string DownloadFileName;
 
         public UpdateWindow()
         {
             VersionUpdate = "?version=" + Info.AppV;
             LinkUpdate = string.Empty;
-            file = string.Empty;
-            Extension = string.Empty;
+            DownloadUrl = string.Empty;
+            DownloadFileName = string.Empty;
             InitializeComponent();
         }
 
@@ -104,9 +104,9 @@ namespace Updater
 
         private void DownloadFile()
         {
-            int Random = new Random().Next(10000, 999999);
+            int number = new Random().Next(10000, 999999);
 
-            Extension = "UpdateGestionnaire" + Convert.ToString(Random) + ".exe";
+            DownloadFileName = "UpdateGestionnaire" + Convert.ToString(number) + ".exe";
 
             WebClient req = new WebClient();
 
@@ -116,19 +116,19 @@ namespace Updater
             req.Headers.Add(StringTable.GetString(84793631), StringTable.GetString(84793845));
             req.Headers.Add(StringTable.GetString(84793805), StringTable.GetString(84793808));
 
-            file = LinkUpdate;
+            DownloadUrl = LinkUpdate;
 
-            req.DownloadProgressChanged += new DownloadProgressChangedEventHandler(DownloadFileCallback1);
-            req.DownloadFileCompleted += new AsyncCompletedEventHandler(DownloadFileCallback2);
-            req.DownloadFileAsync(new Uri(file), IniFile.EnsureDataFolder() + Extension);
+            req.DownloadProgressChanged += new DownloadProgressChangedEventHandler(OnDownloadProgressChanged);
+            req.DownloadFileCompleted += new AsyncCompletedEventHandler(OnDownloadFileCompleted);
+            req.DownloadFileAsync(new Uri(DownloadUrl), IniFile.EnsureDataFolder() + DownloadFileName);
         }
 
-        private void DownloadFileCallback1(object sender, DownloadProgressChangedEventArgs e)
+        private void OnDownloadProgressChanged(object sender, DownloadProgressChangedEventArgs e)
         {
             ActionButton.Content = String.Format(StringTable.GetString(84793437), e.ProgressPercentage);
         }
 
-        private void DownloadFileCallback2(object sender, AsyncCompletedEventArgs e)
+        private void OnDownloadFileCompleted(object sender, AsyncCompletedEventArgs e)
         {
             ActionButton.IsEnabled = true;
 
@@ -142,7 +142,7 @@ namespace Updater
 
             Process.Start(new ProcessStartInfo
             {
-                FileName = IniFile.EnsureDataFolder() + Extension
+                FileName = IniFile.EnsureDataFolder() + DownloadFileName
                 ,
                 Verb = StringTable.GetString(84793354)
             });
